@@ -5,8 +5,8 @@
  * file's NetRemoteTOD is the only one of that name. */
 #include <dlfcn.h>
 #include <iconv.h>
+#include <stddef.h>
 #include <stdint.h>
-#include <string.h>
 
 static void *samba(const char *name)
 {
@@ -38,17 +38,13 @@ uint32_t NetRemoteTOD(const uint16_t *server_name, uint8_t **buffer)
         set_username(ctx, "");
         set_password(ctx, "");
     }
-    if (server_name) {
-        while (server_name[in_left / 2])
-            in_left += 2;
-        cd = iconv_open("UTF-8", "UTF-16LE");
-        if (cd == (iconv_t)-1)
-            return 87; /* ERROR_INVALID_PARAMETER */
-        iconv(cd, &in, &in_left, &out, &out_left);
-        iconv_close(cd);
-        *out = '\0';
-    }
-    return remote_tod(server_name ? name : NULL, buffer);
+    while (server_name[in_left / 2])
+        in_left += 2;
+    cd = iconv_open("UTF-8", "UTF-16LE");
+    iconv(cd, &in, &in_left, &out, &out_left);
+    iconv_close(cd);
+    *out = '\0';
+    return remote_tod(name, buffer);
 }
 
 uint32_t NetApiBufferFree(void *buffer)
