@@ -155,7 +155,6 @@ Public Class Service1
     Public Function GetNetRemoteTOD(ByVal strServerName As String) As Date
         Dim ptrTOD_Info As IntPtr
         Dim todinfo As New TIME_OF_DAY_INFO
-        Dim RetDate As Date = Date.Now
         Try
 
             'Append a terminating null to the ServerName
@@ -183,14 +182,14 @@ Public Class Service1
                 ' logged even if setting the clock then fails.
                 EventLog.WriteEntry(myTrial & "The Local Time Sync service has updated the local time.", System.Diagnostics.EventLogEntryType.Information)
             Else
-                ' Returning Date.Now on failure means the caller's assignment leaves the clock
-                ' where it already is instead of moving it.
-                GetNetRemoteTOD = RetDate
+                ' Returning Date.Now as it is after the call, which can block until its timeout,
+                ' means the caller's assignment leaves the clock where it already is.
+                GetNetRemoteTOD = Date.Now
                 EventLog.WriteEntry(myTrial & "ERROR: Local Time Sync service - Error retrieving time...", System.Diagnostics.EventLogEntryType.Error)
             End If
 
         Catch
-            GetNetRemoteTOD = RetDate
+            GetNetRemoteTOD = Date.Now
             EventLog.WriteEntry(myTrial & "ERROR: Local Time Sync service - Error in internal function..." & Err.Description, System.Diagnostics.EventLogEntryType.Error)
         End Try
     End Function
@@ -484,7 +483,7 @@ Public Class Service1
     Public Function Load_PreSettings_File() As Boolean
 
         If System.IO.File.Exists(Environment.SystemDirectory & "\H1T5_7\ENG\MainVars.lts7") = True Then
-            Dim sR As New System.IO.StreamReader(Environment.SystemDirectory & "\H1T5_7\ENG\MainVars.lts7")
+            Using sR As New System.IO.StreamReader(Environment.SystemDirectory & "\H1T5_7\ENG\MainVars.lts7")
             Dim sTmp As String = ""
             Dim sLine As String = ""
             Dim iC As Integer = 0
@@ -508,7 +507,8 @@ Public Class Service1
                     ElseIf sTmp Like "^TimeInterval*" Then
                         iL = InStr(sTmp, "~")
                         svTmp = Strings.Right(sTmp, Len(sTmp) - iL)
-                        ' A non-numeric value makes CLng throw, and nothing here catches it.
+                        ' A non-numeric value makes CLng throw, and nothing here catches it; Using
+                        ' still closes the file.
                         myTimeInt = CLng(svTmp)
                     ElseIf sTmp Like "^RegCode*" Then
                         iL = InStr(sTmp, "~")
@@ -518,7 +518,7 @@ Public Class Service1
 
                 End If
             End While
-            sR.Close()
+            End Using
         End If
 
     End Function

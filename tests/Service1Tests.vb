@@ -86,12 +86,15 @@ Public Class Service1Tests
 
     <Fact>
     Public Sub Tick_WhenNoServerAnswers_LogsTheErrorAndKeepsThePresentTime()
-        Service.myCompName = "no-such-server.invalid"
-        Dim before As Date = Date.Now
+        ' A server on this machine that takes the call and never answers; dropped after 2 s.
+        Dim silent As New TcpListener(IPAddress.Parse("127.0.0.2"), 445)
+        silent.Start()
+        Task.Delay(2000).ContinueWith(Sub(t) silent.Stop())
+        Service.myCompName = "127.0.0.2"
 
         Tick()
 
         Assert.Equal({"ERROR: Local Time Sync service - Error retrieving time..."}, Logged())
-        Assert.InRange(Clock.TimeOfDay, before, Date.Now)
+        Assert.InRange(Clock.TimeOfDay, Date.Now.AddSeconds(-1), Date.Now)
     End Sub
 End Class
