@@ -485,10 +485,6 @@ Public Class Service1
         If System.IO.File.Exists(Environment.SystemDirectory & "\H1T5_7\ENG\MainVars.lts7") = True Then
             Using sR As New System.IO.StreamReader(Environment.SystemDirectory & "\H1T5_7\ENG\MainVars.lts7")
             Dim sTmp As String = ""
-            Dim sLine As String = ""
-            Dim iC As Integer = 0
-            Dim bR As Byte = 0
-            Dim dbl As Double = 0.0
             Dim iL As Integer = 0
             Dim svTmp As String = ""
             While Not sR.EndOfStream
