@@ -195,7 +195,7 @@ Public Class Service1
     End Function
 
     ' The method called when the Timer is invoked.
-    Private Sub OnTimedEvent(ByVal [state] As [Object])
+    Private Sub OnTimedEvent(ByVal state As Object)
         ' Ticks run on thread-pool threads, so a read slower than the interval can overlap with
         ' the next tick.
         Try
